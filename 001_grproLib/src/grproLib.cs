@@ -6,6 +6,23 @@ namespace grproLib
     using System.Runtime.InteropServices;
 
     /// <summary>
+    /// Base interface of the component's objects; only its GUID is needed here, no member of it is
+    /// called.
+    /// </summary>
+    [TypeIdentifier()]
+    [Guid("07120975-B963-4F85-9B4D-0AC979FEBB5D")]
+    [ComImport()]
+    public interface IGRObject
+    {
+    }
+}
+
+namespace grproLib
+{
+    using System;
+    using System.Runtime.InteropServices;
+
+    /// <summary>
     /// Local COM interface definition matched to the component's type by this GUID, so the
     /// interface name and namespace can differ but the GUID must stay unchanged.
     /// </summary>

@@ -36,7 +36,7 @@ Public Class SelectSqlserverDialog
 
     End Sub
 
-    Private panel_mover As lh_SqlServerSelect.lh.form.panel.panel_scroll
+    Private panel_mover As velbevex.form.panel.panel_scroll
     Private VThread As Thread
     Private Sub sqlserverlist_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
@@ -50,9 +50,9 @@ Public Class SelectSqlserverDialog
         Panel_main.Size = New Size(559, 192)
         Panel_查看服务器.Parent = Panel_main
         Panel_服务器设置.Parent = Panel_main
-        panel_mover = New lh.form.panel.panel_scroll(Panel_main)
-        Dim form_move As New lh.form.SetFormMover(Me, 10)
-        Dim form_round As New lh.form.FormRound(Me)
+        panel_mover = New velbevex.form.panel.panel_scroll(Panel_main)
+        Dim form_move As New velbevex.form.SetFormMover(Me, 10)
+        Dim form_round As New velbevex.form.FormRound(Me)
         Label_close.Parent = Me
         Label_close.BringToFront()
         Label_close.Location = New Point(581, 23)
@@ -326,19 +326,19 @@ Public Class SelectSqlserverDialog
 
     Private Sub SaveSeting()
 
-        Xml_config.Write("SqlServer_Select/SqlServerconnectionstring", lh.security.DesCipher.Encode(GetSelectedSqlconnectionstring, DesKey))
-        Xml_config.Write("SqlServer_Select/SqlServerName", lh.security.DesCipher.Encode(GetSelectedServerName, DesKey))
-        Xml_config.Write("SqlServer_Select/SqlServerUser", lh.security.DesCipher.Encode(GetSelectedUserName, DesKey))
-        Xml_config.Write("SqlServer_Select/SqlServerPasswrod", lh.security.DesCipher.Encode(GetSelectedUserPasswrod, DesKey))
+        Xml_config.Write("SqlServer_Select/SqlServerconnectionstring", velbevex.security.DesCipher.Encode(GetSelectedSqlconnectionstring, DesKey))
+        Xml_config.Write("SqlServer_Select/SqlServerName", velbevex.security.DesCipher.Encode(GetSelectedServerName, DesKey))
+        Xml_config.Write("SqlServer_Select/SqlServerUser", velbevex.security.DesCipher.Encode(GetSelectedUserName, DesKey))
+        Xml_config.Write("SqlServer_Select/SqlServerPasswrod", velbevex.security.DesCipher.Encode(GetSelectedUserPasswrod, DesKey))
 
 
     End Sub
     Private Sub ReadSeting()
 
-        GetSelectedSqlconnectionstring = lh.security.DesCipher.Decode(Xml_config.Read("SqlServer_Select/SqlServerconnectionstring", ""), DesKey)
-        TextBox_服务器地址.Text = lh.security.DesCipher.Decode(Xml_config.Read("SqlServer_Select/SqlServerName", ""), DesKey)
-        TextBox_服务器账号.Text = lh.security.DesCipher.Decode(Xml_config.Read("SqlServer_Select/SqlServerUser", ""), DesKey)
-        TextBox_服务器密码.Text = lh.security.DesCipher.Decode(Xml_config.Read("SqlServer_Select/SqlServerPasswrod", ""), DesKey)
+        GetSelectedSqlconnectionstring = velbevex.security.DesCipher.Decode(Xml_config.Read("SqlServer_Select/SqlServerconnectionstring", ""), DesKey)
+        TextBox_服务器地址.Text = velbevex.security.DesCipher.Decode(Xml_config.Read("SqlServer_Select/SqlServerName", ""), DesKey)
+        TextBox_服务器账号.Text = velbevex.security.DesCipher.Decode(Xml_config.Read("SqlServer_Select/SqlServerUser", ""), DesKey)
+        TextBox_服务器密码.Text = velbevex.security.DesCipher.Decode(Xml_config.Read("SqlServer_Select/SqlServerPasswrod", ""), DesKey)
 
 
     End Sub

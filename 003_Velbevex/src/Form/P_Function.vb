@@ -11,7 +11,7 @@ Namespace Form
             Console.WriteLine(box.Text)
             ' Assigning Text here raises TextChanged again. The second pass matches its own
             ' result, so it stops. Text with no match, such as "12" with no dot, becomes empty.
-            box.Text = Regex.Match(box.Text, "^\d+[\.][\d]*$", RegexOptions.Multiline).Value
+            box.Text = System.Text.RegularExpressions.Regex.Match(box.Text, "^\d+[\.][\d]*$", RegexOptions.Multiline).Value
         End Sub
     End Class
 End Namespace

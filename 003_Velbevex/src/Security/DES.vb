@@ -3,7 +3,7 @@ Imports System.Text
 Imports System.Security.Cryptography
 
 Namespace security
-Public Class DES
+Public Class DesCipher
     Public Shared _KEY As String = "YOUR_KEY"
     Public Shared _IV As String = "YOUR_IV_"
     Public Shared Function Encode(ByVal data As String, Optional ByVal deskey As String = "") As String

@@ -107,7 +107,7 @@ Namespace data.page
         End Sub
         Private Sub text_changed(ByVal sender As Object, ByVal e As System.EventArgs)
             ' \d* matches only at the start, so "12a3" keeps "12" and "a12" becomes empty.
-            Dim Regex As Regex = New Regex("\d*")
+            Dim Regex As System.Text.RegularExpressions.Regex = New System.Text.RegularExpressions.Regex("\d*")
             _textbox_pageindex.Text = Regex.Match(_textbox_pageindex.Text).Value
 
         End Sub

@@ -1,11 +1,11 @@
 Imports System.Windows.Forms
 Imports System.Xml
-Namespace lh.config
+Namespace Config
 ''' <summary>
 ''' Settings are addressed by a slash path of element names under the root element. Every write
 ''' saves the whole file at once.
 ''' </summary>
-Class Xml_Config
+Public Class Xml_Config
 
     Private _xmlfilename As String = ""
     Private _xml As XmlDocument
@@ -124,16 +124,16 @@ Class Xml_Config
     End Property
 
 
-    Public Property ConnectionString(Optional ByVal connanme As String = "default") As String
+    Default Public Property ConnectionString(ByVal connanme As String) As String
         Get
             ' The value is stored encoded under connection/<name>; the setter writes only the
             ' encoded text.
             Dim texstr = Read("connection/" & connanme)
-            texstr = lh.security.DesCipher.Decode(texstr, "")
+            texstr = security.DesCipher.Decode(texstr, "")
             Return texstr
         End Get
         Set(value As String)
-            Dim texstr = lh.security.DesCipher.Encode(value, "")
+            Dim texstr = security.DesCipher.Encode(value, "")
             Write("connection/" & connanme, texstr)
             Me._xml.Save(Me._xmlfilename)
         End Set
