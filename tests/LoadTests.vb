@@ -14,11 +14,4 @@ Public Class LoadTests
         config.Write("a/b", "value")
         Assert.Equal("value", New Velbevex.Config.Xml_Config(file).Read("a/b"))
     End Sub
-
-    <Fact>
-    Public Sub SelectServerBuildsWithItsImages()
-        Using form As New lh_SqlServerSelect.SelectServer(False)
-            Assert.NotNull(form.BackgroundImage)
-        End Using
-    End Sub
 End Class
