@@ -313,7 +313,7 @@ class Engine(Catalog catalog)
                 return;
             case "create" when second == "database": CreateDatabase(text); return;
             case "create" when second is "procedure" or "proc":
-                m = Regex.Match(text, @"^create\s+proc(?:edure)?\s+(\S+?)\s*(.*?)\s+as\s+(.*)$", I);
+                m = Regex.Match(text, @"^create\s+proc(?:edure)?\s+(\S+)\s+(.*?)\bas\s+(.*)$", I);
                 Execute("create table if not exists __procedures(name text primary key collate nocase, parameters text, body text)");
                 Query("insert into __procedures values(@name, @parameters, @body)", new() { ["@name"] = Unquote(m.Groups[1].Value), ["@parameters"] = m.Groups[2].Value, ["@body"] = m.Groups[3].Value });
                 results.Add(new Result());
