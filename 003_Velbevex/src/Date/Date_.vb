@@ -61,8 +61,8 @@ Public Class Date_
                 Vdd = Vdd + 1
             End If
             If Vdd >= 31 Then
-                VMonth = 0
-                Vdd = Vdd + 1
+                Vdd = 0
+                VMonth = VMonth + 1
             End If
             If VMonth >= 12 Then
                 VMonth = 0

@@ -13,6 +13,7 @@ Namespace data
 Public Class ToExcel
     Public Shared Sub form_DataGridviewToExcel(ByVal DataGridView As DataGridView, ByVal filename As String)
         If DataGridView.Rows.Count > 0 Then
+            WriteGrid(DataGridView, filename)
         End If
     End Sub
     ''' <summary>
@@ -26,81 +27,86 @@ Public Class ToExcel
         SFD.FilterIndex = 1
         SFD.DefaultExt = ".xls"
         If SFD.ShowDialog = Windows.Forms.DialogResult.OK Then
-            Dim strName As String = SFD.FileName
-            ' The file is deleted first because OpenOrCreate does not truncate, so a shorter
-            ' export would otherwise leave old bytes at the end.
-            If File.Exists(strName) Then
-                File.Delete(strName)
+            WriteGrid(m_DataView, SFD.FileName)
+            MsgBox("保存EXCEL成功", , "提示")
+        End If
+    End Sub
+    ''' <summary>
+    ''' Writes the visible columns of the grid to strName, as the class comment gives the format.
+    ''' </summary>
+    Private Shared Sub WriteGrid(ByVal m_DataView As DataGridView, ByVal strName As String)
+        ' The file is deleted first because OpenOrCreate does not truncate, so a shorter
+        ' export would otherwise leave old bytes at the end.
+        If File.Exists(strName) Then
+            File.Delete(strName)
+        End If
+
+        Dim strHTML As String = ""
+        Dim fs As New FileStream(strName, FileMode.OpenOrCreate, FileAccess.Write)
+        Dim sw As New StreamWriter(fs, Encoding.Unicode)
+        Dim i As Integer
+        Dim j As Integer
+        Dim k As Integer ''代表第几行
+        Dim str As String
+
+        For i = 0 To m_DataView.Columns.Count - 1
+            If m_DataView.Columns(i).Visible Then
+                ' Each value, header included, is followed by a tab, so every line ends with a
+                ' trailing tab.
+                strHTML &= m_DataView.Columns(i).HeaderText.ToString & Convert.ToChar(9)
+
             End If
 
-            Dim strHTML As String = ""
-            Dim fs As New FileStream(strName, FileMode.OpenOrCreate, FileAccess.Write)
-            Dim sw As New StreamWriter(fs, Encoding.Unicode)
-            Dim i As Integer
-            Dim j As Integer
-            Dim k As Integer ''代表第几行
-            Dim str As String
+        Next
 
-            For i = 0 To m_DataView.Columns.Count - 1
-                If m_DataView.Columns(i).Visible Then
-                    ' Each value, header included, is followed by a tab, so every line ends with a
-                    ' trailing tab.
-                    strHTML &= m_DataView.Columns(i).HeaderText.ToString & Convert.ToChar(9)
+        sw.WriteLine(strHTML)
+        strHTML = ""
+        For k = 0 To m_DataView.Rows.Count - 1
+            ' Column 0 is written as it stands; the line break and tab replacement below
+            ' applies only from column 1 on.
+            If m_DataView.Columns(0).Visible Then
+                ' An empty cell becomes a single space, so every line keeps the same number of
+                ' fields as the header.
+                If m_DataView.Rows(k).Cells(0).Value Is Nothing Then
+                    strHTML &= Convert.ToString(" ") & Convert.ToChar(9)
+                Else
+                    strHTML &= m_DataView.Rows(k).Cells(0).Value.ToString & Convert.ToChar(9)
+                End If
+            End If
 
+
+            For j = 1 To m_DataView.Columns.Count - 1
+                If m_DataView.Columns(j).Visible Then
+                    If m_DataView.Rows(k).Cells(j).Value Is Nothing Then
+                        strHTML &= Convert.ToString(" ") & Convert.ToChar(9)
+                    Else
+                        str = ""
+                        str = m_DataView.Rows(k).Cells(j).Value.ToString
+                        ' Only the CR LF pair is replaced; a lone CR or LF passes through and
+                        ' splits the row in the file.
+                        If str.IndexOf(vbCrLf) >= 0 Then
+                            str = str.Replace(vbCrLf, " ")
+                        End If
+                        ' A tab inside a value would shift every later column one place to the
+                        ' right.
+                        If str.IndexOf(vbTab) >= 0 Then
+                            str = str.Replace(vbTab, " ")
+                        End If
+
+                        strHTML &= str & Convert.ToChar(9)
+                    End If
                 End If
 
             Next
+
 
             sw.WriteLine(strHTML)
             strHTML = ""
-            For k = 0 To m_DataView.Rows.Count - 1
-                ' Column 0 is written as it stands; the line break and tab replacement below
-                ' applies only from column 1 on.
-                If m_DataView.Columns(0).Visible Then
-                    ' An empty cell becomes a single space, so every line keeps the same number of
-                    ' fields as the header.
-                    If m_DataView.Rows(k).Cells(0).Value Is Nothing Then
-                        strHTML &= Convert.ToString(" ") & Convert.ToChar(9)
-                    Else
-                        strHTML &= m_DataView.Rows(k).Cells(0).Value.ToString & Convert.ToChar(9)
-                    End If
-                End If
-
-
-                For j = 1 To m_DataView.Columns.Count - 1
-                    If m_DataView.Columns(j).Visible Then
-                        If m_DataView.Rows(k).Cells(j).Value Is Nothing Then
-                            strHTML &= Convert.ToString(" ") & Convert.ToChar(9)
-                        Else
-                            str = ""
-                            str = m_DataView.Rows(k).Cells(j).Value.ToString
-                            ' Only the CR LF pair is replaced; a lone CR or LF passes through and
-                            ' splits the row in the file.
-                            If str.IndexOf(vbCrLf) >= 0 Then
-                                str = str.Replace(vbCrLf, " ")
-                            End If
-                            ' A tab inside a value would shift every later column one place to the
-                            ' right.
-                            If str.IndexOf(vbTab) >= 0 Then
-                                str = str.Replace(vbTab, " ")
-                            End If
-
-                            strHTML &= str & Convert.ToChar(9)
-                        End If
-                    End If
-
-                Next
-
-
-                sw.WriteLine(strHTML)
-                strHTML = ""
-            Next
-            ' Closing the writer flushes its buffered text; without it the end of the file can be
-            ' lost.
-            sw.Close()
-            fs.Close()
-            MsgBox("保存EXCEL成功", , "提示")
-        End If
+        Next
+        ' Closing the writer flushes its buffered text; without it the end of the file can be
+        ' lost.
+        sw.Close()
+        fs.Close()
     End Sub
     ''' <summary>
     ''' Instance method, unlike the grid overload, so it needs a ToExcel object; all columns are
