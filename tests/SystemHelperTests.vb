@@ -32,18 +32,24 @@ Public Class EventLogTests
 End Class
 
 Public Class ServiceHostTests
+    ''' <summary>
+    ''' Mono reads the configuration once a process, so the addresses read are those that the file
+    ''' held at the start, and the written ones are checked in the file.
+    ''' </summary>
     <Fact>
-    Public Sub EndpointAddressesAreWrittenToTheConfigAndReadBack()
+    Public Sub EndpointAddressesAreReadFromAndWrittenToTheConfig()
+        Dim configFile = AppDomain.CurrentDomain.SetupInformation.ConfigurationFile
+        Dim address = Function(kind As String, name As String) Xml.Linq.XDocument.Load(configFile).Descendants(kind).Elements("endpoint").First(Function(e) CStr(e.Attribute("name")) = name).Attribute("address").Value
         Dim host As New net.ServiceHost()
+        Assert.Equal(address("service", "OrdersEndpoint"), host.GetServerEndpointAddress("OrdersEndpoint"))
+        Assert.Equal(address("client", "StockClient"), host.GetClientEndpointAddress("StockClient"))
+        Assert.Equal("", host.GetServerEndpointAddress("Missing"))
+
         Dim port = New Random().Next(10000, 60000)
         host.SetServerEndpointAddress("OrdersEndpoint", $"http://127.0.0.1:{port}/orders")
         host.SetClientEndpointAddress("StockClient", $"http://127.0.0.1:{port}/stock")
-        Assert.Equal($"http://127.0.0.1:{port}/orders", host.GetServerEndpointAddress("OrdersEndpoint"))
-        Assert.Equal($"http://127.0.0.1:{port}/stock", host.GetClientEndpointAddress("StockClient"))
-        Assert.Equal("", host.GetServerEndpointAddress("Missing"))
-        Dim saved = File.ReadAllText(AppDomain.CurrentDomain.SetupInformation.ConfigurationFile)
-        Assert.Contains($"http://127.0.0.1:{port}/orders", saved)
-        Assert.Contains($"http://127.0.0.1:{port}/stock", saved)
+        Assert.Equal($"http://127.0.0.1:{port}/orders", address("service", "OrdersEndpoint"))
+        Assert.Equal($"http://127.0.0.1:{port}/stock", address("client", "StockClient"))
     End Sub
 End Class
 
