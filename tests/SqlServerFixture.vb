@@ -23,7 +23,8 @@ Public Class SqlServerFixture
         Loop
         Dim standin = Path.Combine(root, "stubs", "sqlserver", "bin", "Debug", "net10.0", "sqlserver-standin.dll")
         _server = Process.Start(New ProcessStartInfo("dotnet", $"""{standin}"" --port {port} --user sa --password secret --data ""{DataFolder}""") With {.UseShellExecute = False, .RedirectStandardOutput = True})
-        _server.StandardOutput.ReadLine()
+        Dim first = _server.StandardOutput.ReadLine()
+        If first Is Nothing OrElse Not first.StartsWith("listening") Then Throw New InvalidOperationException("the SQL Server stand-in did not start: " & standin)
         ConnectionString = $"Server=127.0.0.1,{port};Database=master;User Id=sa;Password=secret;"
     End Sub
 
