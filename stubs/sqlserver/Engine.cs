@@ -104,7 +104,7 @@ class Engine(Catalog catalog)
     public void Transaction(string statement)
     {
         try { Execute(statement); }
-        catch (SqliteException e) when (statement == "ROLLBACK") { _ = e; }
+        catch (SqliteException) when (statement == "ROLLBACK") { }
         catch (SqliteException e) { throw new SqlError(e.Message); }
     }
 

@@ -1,6 +1,5 @@
 // Part of the SQL Server stand-in: TDS data types, read from RPC parameters and written in results.
 using System.Globalization;
-using System.Numerics;
 using System.Text;
 
 enum Kind { Int4, Int8, Float, NVarChar, NVarCharMax, VarBinary }
@@ -69,38 +68,20 @@ static class TdsValue
         var type = r.ReadByte();
         switch (type)
         {
-            case 0x1F: return null;
-            case 0x30 or 0x32: return (long)r.ReadByte();
-            case 0x34: return (long)r.ReadInt16();
-            case 0x38: return (long)r.ReadInt32();
-            case 0x7F: return r.ReadInt64();
-            case 0x3B: return (double)r.ReadSingle();
-            case 0x3E: return r.ReadDouble();
-            case 0x26 or 0x68 or 0x6D or 0x6E or 0x6F or 0x24:
+            case 0x26 or 0x68 or 0x6D:
             {
                 r.ReadByte();
                 var b = r.ReadBytes(r.ReadByte());
-                if (b.Length == 0) return null;
-                return type switch
+                return b.Length switch
                 {
-                    0x26 or 0x68 => b.Length switch { 1 => b[0], 2 => BitConverter.ToInt16(b), 4 => BitConverter.ToInt32(b), _ => (object)BitConverter.ToInt64(b) },
-                    0x6D => b.Length == 4 ? BitConverter.ToSingle(b) : (object)BitConverter.ToDouble(b),
-                    0x6E => (object)((b.Length == 4 ? BitConverter.ToInt32(b) : (long)BitConverter.ToInt32(b) << 32 | BitConverter.ToUInt32(b, 4)) / 10000.0),
-                    0x6F => (b.Length == 4
-                        ? new DateTime(1900, 1, 1).AddDays(BitConverter.ToUInt16(b)).AddMinutes(BitConverter.ToUInt16(b, 2))
-                        : new DateTime(1900, 1, 1).AddDays(BitConverter.ToInt32(b)).AddMilliseconds(BitConverter.ToUInt32(b, 4) * 10 / 3.0)).ToString("yyyy-MM-dd HH:mm:ss.fff"),
-                    _ => new Guid(b).ToString(),
-                } switch { byte v => (long)v, short v => (long)v, int v => (long)v, float v => (double)v, var v => v };
-            }
-            case 0x6A or 0x6C:
-            {
-                r.ReadByte(); r.ReadByte();
-                var scale = r.ReadByte();
-                var length = r.ReadByte();
-                if (length == 0) return null;
-                var positive = r.ReadByte() == 1;
-                var magnitude = (double)new BigInteger(r.ReadBytes(length - 1), isUnsigned: true) / Math.Pow(10, scale);
-                return positive ? magnitude : -magnitude;
+                    0 => null,
+                    1 => (long)b[0],
+                    2 => (long)BitConverter.ToInt16(b),
+                    4 when type == 0x6D => (double)BitConverter.ToSingle(b),
+                    4 => (long)BitConverter.ToInt32(b),
+                    _ when type == 0x6D => BitConverter.ToDouble(b),
+                    _ => BitConverter.ToInt64(b),
+                };
             }
             case 0xE7 or 0xEF or 0xA7 or 0xAF or 0xA5 or 0xAD:
             {
