@@ -33,6 +33,7 @@ Public Class DataSqlTests
         Next
         Assert.Equal({"ID", "c_NVarChar", "c_Int", "c_Float", "c_DateTime"}, data.GetColumnName("things"))
         Assert.True(data.DeleteColumn("things", "c_Int"))
+        Assert.False(data.DeleteColumn("nothings", "c_Int"))
         Assert.False(data.IsColumnExists("things", "c_Int"))
         Assert.True(data.IsColumnExists("things", "c_Float"))
         Assert.True(data.DeleteTable("things"))

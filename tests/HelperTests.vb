@@ -90,7 +90,9 @@ Public Class FormHelperTests
             Dim round As New Form.FormRound(window)
             Assert.NotNull(window.Region)
             Using g = window.CreateGraphics()
-                Assert.False(window.Region.IsVisible(1, 1, g))
+                For Each corner In {New Point(4, 4), New Point(295, 4), New Point(295, 395), New Point(4, 395)}
+                    Assert.False(window.Region.IsVisible(corner, g))
+                Next
                 Assert.True(window.Region.IsVisible(150, 200, g))
             End Using
         End Using

@@ -19,7 +19,7 @@ Public Class FormRound
         Dim g As Graphics = _from.CreateGraphics
         pa.AddArc(x, y, diameter, diameter, 180, 90)
         pa.AddArc(width - diameter, y, diameter, diameter, 270, 90)
-        pa.AddArc(width - (diameter \ 2), height - (diameter \ 2), diameter \ 2, diameter \ 2, 0, 90)
+        pa.AddArc(width - diameter, height - diameter, diameter, diameter, 0, 90)
         pa.AddArc(x, height - diameter, diameter, diameter, 90, 90)
 
         ' Closing the figure joins the corner arcs with straight edges.

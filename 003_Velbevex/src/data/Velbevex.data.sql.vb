@@ -515,7 +515,7 @@ Public Class sql
     End Function
 
     Public Function DeleteColumn(TableName As String, ColumnName As String) As Boolean
-        Dim defaultName = Me.ExecuteScalar("SELECT TOP 1 [id] from [sysobjects] where [type] = 'u' and NAME='" & TableName.Replace("'", "''") & "'").ToString
+        Dim defaultName = Convert.ToString(Me.ExecuteScalar("SELECT TOP 1 [id] from [sysobjects] where [type] = 'u' and NAME='" & TableName.Replace("'", "''") & "'"))
         If String.IsNullOrEmpty(defaultName) Then
             Return False
         End If
