@@ -43,6 +43,30 @@ Public Class DataSqlTests
     End Sub
 
     <Fact>
+    Public Sub BackupRestoreDetachAndAttach()
+        Dim master As New sql(_server.ConnectionString)
+        Dim shop = Database("shop")
+        shop.ExecuteNonQuery("create table goods(id int)")
+        shop.ExecuteNonQuery("insert into goods values(7)")
+        Dim goods = Function(name As String) New sql(_server.ConnectionString.Replace("master", name)).ExecuteScalar("select id from goods")
+
+        Dim backup = Path.Combine(_server.DataFolder, "shop.bak")
+        Assert.True(master.Database_Backup("shop", backup))
+        Assert.True(master.Database_Backup_Restore(backup, "shop_copy"))
+        Assert.Equal(7, goods("shop_copy"))
+        Assert.True(master.Database_Backup_Restore(backup, "shop_moved", "shop", _server.DataFolder & Path.DirectorySeparatorChar))
+        Assert.Equal(Path.Combine(_server.DataFolder, "shop_moved.mdf"), master.GetDataBaseFilePath("shop_moved"))
+        Assert.False(master.Database_Backup_Restore(backup & ".missing", "shop_lost"))
+
+        Dim file = master.GetDataBaseFilePath("shop")
+        Assert.True(master.Database_separation("shop"))
+        Assert.False(master.isDatabaseExists("shop"))
+        Assert.True(IO.File.Exists(file))
+        Assert.True(master.Database_additional("shop_again", file))
+        Assert.Equal(7, goods("shop_again"))
+    End Sub
+
+    <Fact>
     Public Sub InsertUpdateReadAndProcedure()
         Dim data = Database("rows_db")
         data.ExecuteNonQuery("create table items(id INT IDENTITY(1,1) PRIMARY KEY, name nvarchar(50), qty int)")

@@ -53,7 +53,8 @@ Public Class DialogTests
 
     ''' <summary>
     ''' Builds the dialog the way its constructor does once its key check has passed: base Form
-    ''' constructor, field values, InitializeComponent and its Load handler.
+    ''' constructor, field values, InitializeComponent and its Load handler, then waits for the
+    ''' server scan that Load starts.
     ''' </summary>
     Friend Shared Function DialogBehindItsCheck() As SelectSqlserverDialog
         Dim type = GetType(SelectSqlserverDialog)
@@ -67,6 +68,12 @@ Public Class DialogTests
         type.GetMethod("InitializeComponent", flags).Invoke(dialog, Nothing)
         AddHandler dialog.Load, CType([Delegate].CreateDelegate(GetType(EventHandler), dialog, "sqlserverlist_Load"), EventHandler)
         dialog.Show()
+        ' Load starts the server scan on its own thread; let its invoked steps finish first.
+        Dim waited = Stopwatch.StartNew()
+        Do While dialog.PictureBox1.Visible AndAlso waited.Elapsed.TotalSeconds < 30
+            Application.DoEvents()
+            Threading.Thread.Sleep(20)
+        Loop
         Return dialog
     End Function
 

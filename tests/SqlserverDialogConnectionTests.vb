@@ -1,0 +1,29 @@
+<Collection("sqlserver")>
+Public Class SqlserverDialogConnectionTests
+    Private ReadOnly _server As SqlServerFixture
+
+    Public Sub New(server As SqlServerFixture)
+        _server = server
+    End Sub
+
+    Private Function Test(password As String) As String
+        Using dialog = DialogTests.DialogBehindItsCheck()
+            dialog.TextBox_服务器地址.Text = _server.ConnectionString.Split(";"c)(0).Substring("Server=".Length)
+            dialog.TextBox_服务器账号.Text = "sa"
+            dialog.TextBox_服务器密码.Text = password
+            dialog.Button4.PerformClick()
+            Dim waited = Stopwatch.StartNew()
+            Do Until (dialog.Button4.Enabled AndAlso Not dialog.Label_server_info.Text.StartsWith("正在检测")) OrElse waited.Elapsed.TotalSeconds > 30
+                Application.DoEvents()
+                Threading.Thread.Sleep(20)
+            Loop
+            Return dialog.Label_server_info.Text
+        End Using
+    End Function
+
+    <Fact>
+    Public Sub ConnectionTestShowsSuccessAndFailure()
+        Assert.StartsWith("服务器连接成功!", Test("secret"))
+        Assert.StartsWith("服务器连接失败!", Test("wrong"))
+    End Sub
+End Class
