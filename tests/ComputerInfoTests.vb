@@ -19,8 +19,9 @@ Public Class ComputerInfoTests
         Dim hostName = ReadTrimmed("/proc/sys/kernel/hostname")
         Assert.Equal(hostName & "\" & Environment.UserName, Computer_info.GetUserName())
         Dim systemTypes As New Dictionary(Of String, String) From {{"x86_64", "x64-based PC"}, {"aarch64", "ARM64-based PC"}, {"i686", "X86-based PC"}}
-        Dim uname = Process.Start(New ProcessStartInfo("uname", "-m") With {.UseShellExecute = False, .RedirectStandardOutput = True})
-        Assert.Equal(systemTypes(uname.StandardOutput.ReadToEnd().Trim()), Computer_info.GetSystemType())
+        Using uname = Process.Start(New ProcessStartInfo("uname", "-m") With {.UseShellExecute = False, .RedirectStandardOutput = True})
+            Assert.Equal(systemTypes(uname.StandardOutput.ReadToEnd().Trim()), Computer_info.GetSystemType())
+        End Using
 
         ' ProcessorId ends in CPUID leaf 1's EAX: stepping, model and family as /proc/cpuinfo gives them.
         Dim cpu = File.ReadLines("/proc/cpuinfo").TakeWhile(Function(l) l.Trim() <> "").Where(Function(l) l.Contains(":")).

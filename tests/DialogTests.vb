@@ -69,13 +69,21 @@ Public Class DialogTests
         AddHandler dialog.Load, CType([Delegate].CreateDelegate(GetType(EventHandler), dialog, "sqlserverlist_Load"), EventHandler)
         dialog.Show()
         ' Load starts the server scan on its own thread; let its invoked steps finish first.
+        PumpMessagesUntil(Function() Not dialog.PictureBox1.Visible)
+        Return dialog
+    End Function
+
+    ''' <summary>
+    ''' Runs the form thread's messages, so that steps invoked from a dialog's own threads run,
+    ''' until done answers True or 30 seconds have passed.
+    ''' </summary>
+    Friend Shared Sub PumpMessagesUntil(done As Func(Of Boolean))
         Dim waited = Stopwatch.StartNew()
-        Do While dialog.PictureBox1.Visible AndAlso waited.Elapsed.TotalSeconds < 30
+        Do Until done() OrElse waited.Elapsed.TotalSeconds > 30
             Application.DoEvents()
             Threading.Thread.Sleep(20)
         Loop
-        Return dialog
-    End Function
+    End Sub
 
     <Fact>
     Public Sub SqlserverDialogSavesEncodedAndLoadsTheSettingsAgain()

@@ -12,11 +12,7 @@ Public Class SqlserverDialogConnectionTests
             dialog.TextBox_服务器账号.Text = "sa"
             dialog.TextBox_服务器密码.Text = password
             dialog.Button4.PerformClick()
-            Dim waited = Stopwatch.StartNew()
-            Do Until (dialog.Button4.Enabled AndAlso Not dialog.Label_server_info.Text.StartsWith("正在检测")) OrElse waited.Elapsed.TotalSeconds > 30
-                Application.DoEvents()
-                Threading.Thread.Sleep(20)
-            Loop
+            DialogTests.PumpMessagesUntil(Function() dialog.Button4.Enabled AndAlso Not dialog.Label_server_info.Text.StartsWith("正在检测"))
             Return dialog.Label_server_info.Text
         End Using
     End Function
