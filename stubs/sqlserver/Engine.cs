@@ -108,7 +108,13 @@ class Engine(Catalog catalog)
         catch (SqliteException e) { throw new SqlError(e.Message); }
     }
 
-    public List<Result> Run(string batch, Dictionary<string, object> vars) => Guarded(results => Run(Parse(Split(batch)), vars, results));
+    // SQLite checks DDL such as DROP COLUMN against the schema this connection last read, which another
+    // session may have changed since; a read of sqlite_master brings it up to date first.
+    public List<Result> Run(string batch, Dictionary<string, object> vars) => Guarded(results =>
+    {
+        Execute("select 1 from sqlite_master limit 0");
+        Run(Parse(Split(batch)), vars, results);
+    });
 
     public List<Result> Call(string name, Dictionary<string, object> args) => Guarded(results =>
     {
