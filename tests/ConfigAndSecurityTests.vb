@@ -54,6 +54,9 @@ Public Class ConfigAndSecurityTests
         Assert.NotEqual("Server=.;", encoded)
         Assert.Equal("Server=.;", DesCipher.Decode(encoded, "abcdefgh-second"))
         Assert.Equal("Server=.;", DesCipher.Decode(DesCipher.Encode("Server=.;")))
+        For Each key In {"short", "密钥密钥密钥密钥"}
+            Assert.Equal("Server=.;", DesCipher.Decode(DesCipher.Encode("Server=.;", key), key))
+        Next
     End Sub
 
     <Fact>

@@ -11,9 +11,17 @@ Public Class DataSqlTests
     End Sub
 
     Private Function Database(name As String) As sql
-        Dim master As New sql(_server.ConnectionString)
+        Dim master = PoolOfOne(_server.ConnectionString)
         If Not master.isDatabaseExists(name) Then Assert.True(master.CreateDataBase(name))
-        Return New sql(_server.ConnectionString.Replace("master", name))
+        Return PoolOfOne(_server.ConnectionString.Replace("master", name))
+    End Function
+
+    ''' <summary>
+    ''' Its own pool of one connection: a call that leaves a connection open makes the next call
+    ''' wait five seconds for it and fail.
+    ''' </summary>
+    Private Shared Function PoolOfOne(connectionString As String) As sql
+        Return New sql(connectionString) With {.default_connectionstring = connectionString & "Max Pool Size=1;Connect Timeout=5"}
     End Function
 
     Private Shared Function Column(table As DataTable, name As String) As Object()
@@ -22,9 +30,13 @@ Public Class DataSqlTests
 
     <Fact>
     Public Sub CreatesListsAndDeletesDatabasesTablesAndColumns()
-        Dim master As New sql(_server.ConnectionString)
+        Dim master = PoolOfOne(_server.ConnectionString)
         Dim data = Database("catalog_db")
         Assert.Contains("catalog_db", master.GetDataBaseName())
+        Dim named As New sql(_server.ConnectionString.Replace("master", "catalog_db"), "catalog_db")
+        named.sqlcmd("create table named_in_master(id int)", "master")
+        Assert.True(master.IsTableExists("named_in_master"))
+        master.DeleteTable("named_in_master")
         Assert.True(data.CreateTable("things"))
         Assert.True(data.IsTableExists("things"))
         Assert.False(data.IsTableExists("nothings"))
@@ -74,6 +86,8 @@ Public Class DataSqlTests
         Assert.True(data.update("items", New Dictionary(Of String, String) From {{"qty", "5"}}, "where name='pen'"))
         data.ExecuteNonQuery("create procedure add_item @name nvarchar(50), @qty int as insert into items(name, qty) values(@name, @qty)")
         Assert.Equal(1, data.ExecuteProcedure("add_item", {New SqlParameter("@name", "ink"), New SqlParameter("@qty", 7)}))
+        data.getred("select name from items").Close()
+        data.Read("select name from items").Close()
         Dim table = data.ReadTable("select name, qty from items order by id")
         Assert.Equal({"pen", "ink"}, Column(table, "name"))
         Assert.Equal({5, 7}, Column(table, "qty"))
@@ -105,6 +119,9 @@ Public Class DataSqlTests
         Assert.True(data.C_SortRowMoverTop("tasks", "sort", "3"))
         Assert.Equal({0, 2, 1}, sorts())
         Assert.True(data.C_SortRowMoverBottom("tasks", "sort", "1"))
+        Assert.Equal({1, 2, 0}, sorts())
+        data.ExecuteNonQuery("update tasks set sort = sort * 10 + 5")
+        Assert.True(data.C_SortColumn("tasks", "sort"))
         Assert.Equal({1, 2, 0}, sorts())
         Assert.False(data.C_SortRowMoverTop("tasks", "sort", "1; drop table tasks"))
     End Sub
@@ -155,6 +172,10 @@ Public Class DataSqlTests
         Assert.Equal(Enumerable.Range(21, 5), ids(source.GetNextData()))
         Assert.Equal(Enumerable.Range(11, 10), ids(source.GetPreData()))
         Assert.Equal(Enumerable.Range(1, 10), ids(source.GetCoustData(1)))
+        source.GetCoustData(3)
+        source.page_size = 20
+        Assert.Equal(2L, source.page_count)
+        Assert.Equal(Enumerable.Range(21, 5), ids(source.GetNextData()))
 
         Dim empty As New data_page_source(connection, "select * from pages where id > 100", 10)
         Assert.Equal("0", empty.page_index)

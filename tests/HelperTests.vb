@@ -13,6 +13,7 @@ Public Class TextHelperTests
     Public Sub ChinaRoundOnBothSignsAndPercentage()
         Assert.Equal(1.3, Math.Math.ChinaRound(1.25, 1))
         Assert.Equal(-1.2, Math.Math.ChinaRound(-1.25, 1))
+        Assert.Equal(-1.3, Math.Math.ChinaRound(-1.26, 1))
         Assert.Equal("33.3%", Math.Math.Percentage(1, 3))
     End Sub
 
@@ -45,9 +46,10 @@ Public Class DateAddTests
         Assert.Equal("[07]", Tick(0, 0, 0, 0, 0, 0, 6))
         Assert.Equal("[01:00]", Tick(1, 0, 0, 0, 0, 0, 59))
         Assert.Equal("[01:00:00]", Tick(2, 0, 0, 0, 0, 59, 59))
-        Assert.Equal("[01 00:00:00]", Tick(3, 0, 0, 0, 11, 59, 59))
-        Assert.Equal("[01-00 00:00:00]", Tick(4, 0, 0, 30, 11, 59, 59))
-        Assert.Equal("[0001-00-00 00:00:00]", Tick(5, 0, 11, 30, 11, 59, 59))
+        Assert.Equal("[12:00:00]", Tick(2, 0, 0, 0, 11, 59, 59))
+        Assert.Equal("[01 00:00:00]", Tick(3, 0, 0, 0, 23, 59, 59))
+        Assert.Equal("[01-00 00:00:00]", Tick(4, 0, 0, 30, 23, 59, 59))
+        Assert.Equal("[0001-00-00 00:00:00]", Tick(5, 0, 11, 30, 23, 59, 59))
     End Sub
 End Class
 

@@ -45,7 +45,7 @@ Public Class Date_
         ''' 时间线程事件
         ''' </summary>
         Private Sub TimeHandler()
-            ' Carry chain: 60 seconds make a minute, 60 minutes an hour, 12 hours a day; after
+            ' Carry chain: 60 seconds make a minute, 60 minutes an hour, 24 hours a day; after
             ' 3661 ticks ShowType 2 shows 01:01:01.
             Vss = Vss + 1
             If Vss >= 60 Then
@@ -56,7 +56,7 @@ Public Class Date_
                 Vmm = 0
                 Vhh = Vhh + 1
             End If
-            If Vhh >= 12 Then
+            If Vhh >= 24 Then
                 Vhh = 0
                 Vdd = Vdd + 1
             End If

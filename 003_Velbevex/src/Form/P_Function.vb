@@ -20,9 +20,8 @@ Namespace Math
     Public Class Math
         Public Shared Function ChinaRound(value As Double, decimals As Integer) As Double
             If value < 0 Then
-                ' Negative values are shifted up by half a unit of the next digit before rounding.
-                ' With decimals 1, -1.25 becomes -1.2 and rounds to -1.2.
-                Return System.Math.Round(value + 5 / System.Math.Pow(10, decimals + 1), decimals, MidpointRounding.AwayFromZero)
+                ' Negative halves round up: with decimals 1, -1.25 gives -1.2 and -1.26 gives -1.3.
+                Return System.Math.Floor(value * System.Math.Pow(10, decimals) + 0.5) / System.Math.Pow(10, decimals)
             Else
                 Return System.Math.Round(value, decimals, MidpointRounding.AwayFromZero)
             End If

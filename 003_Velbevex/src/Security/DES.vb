@@ -14,6 +14,7 @@ Public Class DesCipher
             deskey = deskey.Substring(0, 8)
         End If
         Dim key() As Byte = Encoding.UTF8.GetBytes(deskey)
+        ReDim Preserve key(7)
         Dim vector() As Byte = Encoding.UTF8.GetBytes(_IV)
         Dim desProvider As New DESCryptoServiceProvider
 
@@ -41,6 +42,7 @@ Public Class DesCipher
             Return ""
         End If
         key = Encoding.UTF8.GetBytes(deskey)
+        ReDim Preserve key(7)
 
 
         Dim vector() As Byte = Encoding.UTF8.GetBytes(_IV)

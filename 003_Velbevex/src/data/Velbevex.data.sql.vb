@@ -27,6 +27,7 @@ Public Class sql
     End Sub
     Public Sub New(connectionstring As String, Optional default_databasename As String = "")
         Me.default_connectionstring = connectionstring
+        If Not String.IsNullOrEmpty(default_databasename) Then Me.default_databasename = default_databasename
         If Me.default_connectionstring.Substring(Me.default_connectionstring.Length - 1, 1) = ";" Then
             Me.default_connectionstring += "Connection Timeout=120"
         Else
@@ -126,6 +127,8 @@ Public Class sql
                 conn.Close()
             End If
             MsgBox(ex.Message)
+        Finally
+            conn.Dispose()
         End Try
     End Function
 
@@ -157,7 +160,7 @@ Public Class sql
         Dim comm As New SqlCommand(sqlcomd, sqlconn)
         Try
             sqlconn.Open()
-            Return comm.ExecuteReader
+            Return comm.ExecuteReader(CommandBehavior.CloseConnection)
         Catch ex As Exception
             If sqlconn.State = ConnectionState.Open Then
                 sqlconn.Close()
@@ -175,7 +178,7 @@ Public Class sql
         Dim comm As New SqlCommand(sqlcomd, sqlconn)
         Try
             sqlconn.Open()
-            Return comm.ExecuteReader
+            Return comm.ExecuteReader(CommandBehavior.CloseConnection)
         Catch ex As Exception
             If sqlconn.State = ConnectionState.Open Then
                 sqlconn.Close()
@@ -217,45 +220,49 @@ Public Class sql
     End Function
 
     Public Function ExecuteNonQuery(SqlCommand As String) As Integer
-        Dim sqlconn As New SqlConnection(Me.default_connectionstring)
-        sqlconn.Open()
-        Dim sql As New SqlClient.SqlCommand(SqlCommand, sqlconn)
-        Return sql.ExecuteNonQuery
+        Using sqlconn As New SqlConnection(Me.default_connectionstring)
+            sqlconn.Open()
+            Dim sql As New SqlClient.SqlCommand(SqlCommand, sqlconn)
+            Return sql.ExecuteNonQuery
+        End Using
     End Function
 
     Public Function ExecuteNonQuery(SqlCommand As String, SqlParam As SqlParameter()) As Integer
-        Dim sqlconn As New SqlConnection(Me.default_connectionstring)
-        sqlconn.Open()
-        Dim sql As New SqlClient.SqlCommand(SqlCommand, sqlconn)
-        For Each para As SqlParameter In SqlParam
-            sql.Parameters.Add(para)
-        Next
-        Return sql.ExecuteNonQuery
+        Using sqlconn As New SqlConnection(Me.default_connectionstring)
+            sqlconn.Open()
+            Dim sql As New SqlClient.SqlCommand(SqlCommand, sqlconn)
+            For Each para As SqlParameter In SqlParam
+                sql.Parameters.Add(para)
+            Next
+            Return sql.ExecuteNonQuery
+        End Using
     End Function
 
     Public Function ExecuteReader(SqlCommand As String) As SqlDataReader
         Dim sqlconn As New SqlConnection(Me.default_connectionstring)
         sqlconn.Open()
         Dim sql As New SqlClient.SqlCommand(SqlCommand, sqlconn)
-        Return sql.ExecuteReader
+        Return sql.ExecuteReader(CommandBehavior.CloseConnection)
     End Function
 
     Public Function ExecuteScalar(SqlCommand As String) As [Object]
-        Dim sqlconn As New SqlConnection(Me.default_connectionstring)
-        sqlconn.Open()
-        Dim sql As New SqlClient.SqlCommand(SqlCommand, sqlconn)
-        Return sql.ExecuteScalar
+        Using sqlconn As New SqlConnection(Me.default_connectionstring)
+            sqlconn.Open()
+            Dim sql As New SqlClient.SqlCommand(SqlCommand, sqlconn)
+            Return sql.ExecuteScalar
+        End Using
     End Function
 
     Public Function ExecuteProcedure(SqlCommand As String, SqlParam As SqlParameter()) As Integer
-        Dim sqlconn As New SqlConnection(Me.default_connectionstring)
-        sqlconn.Open()
-        Dim sql As New SqlClient.SqlCommand(SqlCommand, sqlconn)
-        sql.CommandType = CommandType.StoredProcedure
-        For Each para As SqlParameter In SqlParam
-            sql.Parameters.Add(para)
-        Next
-        Return sql.ExecuteNonQuery
+        Using sqlconn As New SqlConnection(Me.default_connectionstring)
+            sqlconn.Open()
+            Dim sql As New SqlClient.SqlCommand(SqlCommand, sqlconn)
+            sql.CommandType = CommandType.StoredProcedure
+            For Each para As SqlParameter In SqlParam
+                sql.Parameters.Add(para)
+            Next
+            Return sql.ExecuteNonQuery
+        End Using
     End Function
 
     Public Function ExecuteMulit_Tr(Sql As String) As Boolean
@@ -287,7 +294,7 @@ Public Class sql
 
     Public Function C_SortColumn(TableName As String, ColumnName As String) As Boolean
         ''自动排序
-        Dim sqlstr As String = "declare @id int=-1,@index int=-1; select top 1 @id=id from dbo.Frame_Project order by ProjectSort asc; while(@@ROWCOUNT>0) begin set @index=@index+1; update dbo.Frame_Project set ProjectSort=@index where id=@id; select top 1 @id=id from dbo.Frame_Project where id>@id order by ProjectSort asc; end; "
+        Dim sqlstr As String = "update dbo.Frame_Project set ProjectSort=b.rn from (select id, row_number() over(order by ProjectSort asc, id asc)-1 as rn from dbo.Frame_Project) b where dbo.Frame_Project.id=b.id"
         sqlstr = sqlstr.Replace("dbo.Frame_Project", TableName).Replace("ProjectSort", ColumnName)
         If Me.ExecuteMulit_Tr(sqlstr) Then
             Return True
@@ -327,7 +334,7 @@ Public Class sql
         Dim datareader As SqlDataReader
         Dim names As String() = {}
         datareader = Me.ExecuteReader("select * From master.dbo.sysdatabases")
-        If IsNothing(names) Then
+        If IsNothing(datareader) Then
             Return names
         Else
             Do While datareader.Read
@@ -335,6 +342,7 @@ Public Class sql
                 names(names.Count - 1) = datareader("Name").ToString
 
             Loop
+            datareader.Close()
             Return names
         End If
 
@@ -582,11 +590,13 @@ Public Class sql
         Dim sqlcomd As String = "select name from sysobjects where xtype='U' AND name='" & TableName.Replace("'", "''") & "'"
         Dim datareder As SqlDataReader
         datareder = Me.ExecuteReader(sqlcomd)
-        If Not IsNothing(datareder) And datareder.HasRows Then
-            Return True
-        Else
-            Return False
-        End If
+        Using datareder
+            If Not IsNothing(datareder) And datareder.HasRows Then
+                Return True
+            Else
+                Return False
+            End If
+        End Using
     End Function
 
     Public Function IsColumnExists(TableName As String, ColumnName As String) As Boolean

@@ -98,13 +98,15 @@ d:          reader.Close()
             Return str
         Catch ex As Exception
             Return devalue
+        Finally
+            conn.Close()
         End Try
 
     End Function
 
     ''' <summary>
-    ''' Returns Nothing on failure. On success the open connection stays with the reader and is not
-    ''' closed here.
+    ''' Returns Nothing on failure. On success the open connection stays with the reader, and
+    ''' closing the reader closes it.
     ''' </summary>
     Public Shared Function GetDataReader(ByVal sqlcomd As String) As OleDbDataReader
         Dim conn As New OleDbConnection(ls_connstring)
@@ -112,7 +114,7 @@ d:          reader.Close()
         Dim reader As OleDbDataReader = Nothing
         Try
             conn.Open()
-            reader = com.ExecuteReader()
+            reader = com.ExecuteReader(CommandBehavior.CloseConnection)
             Return reader
 
         Catch ex As Exception
@@ -135,7 +137,7 @@ d:          reader.Close()
         Dim reader As OleDbDataReader = Nothing
         Try
             conn.Open()
-            reader = com.ExecuteReader()
+            reader = com.ExecuteReader(CommandBehavior.CloseConnection)
             Return reader
 
         Catch ex As Exception
@@ -169,6 +171,8 @@ d:          reader.Close()
             End If
             MsgBox("AB_" & ex.Message)
 
+        Finally
+            conn.Close()
         End Try
 
     End Function
@@ -214,6 +218,8 @@ d:          reader.Close()
             End If
             MsgBox("AB_" & ex.Message)
 
+        Finally
+            conn.Close()
         End Try
 
     End Function

@@ -14,6 +14,7 @@ Namespace data.page
         Private _default_connectionstring As String
         Private _sqlselectstring As String
         Private _page_size As Integer
+        Private _row_count As Long
 
         ''' <summary>
         ''' The query is used as a derived table, so it must be valid as a subquery and return a
@@ -26,6 +27,7 @@ Namespace data.page
             _page_size = page_size
             _sqlcmd = New sql(connectionstring, "")
             Dim number As Long = _sqlcmd.sqlcmd_Scalar("select count(*) from (" & sqlselectstring & ") a", "0")
+            _row_count = number
             If number = 0 Then
                 _page_count = 0
                 _page_index = 0
@@ -90,6 +92,8 @@ Namespace data.page
             End Get
             Set(ByVal value As String)
                 _page_size = value
+                _page_count = System.Math.Ceiling(_row_count / _page_size)
+                If _page_index > _page_count Then _page_index = _page_count
             End Set
         End Property
 
