@@ -37,15 +37,19 @@ Public Class DialogTests
             Assert.True(form.Panel_服务器设置.Right <= 0)
 
             Dim table As New DataTable()
-            table.Columns.Add("ServerName")
-            table.Rows.Add("localhost")
+            For Each column In {"ServerName", "InstanceName", "IsClustered", "Version"}
+                table.Columns.Add(column)
+            Next
+            table.Rows.Add("localhost", "SQLEXPRESS", "No", "10.0")
+            table.Rows.Add("no-such-host.invalid", DBNull.Value, "No", "10.0")
             form.handes_type_2(New SelectServer.teminfo With {.type = 1})
             form.handes_type_2(New SelectServer.teminfo With {.type = 2, .table = table})
+            Assert.Equal({"no-such-host.invalid", ""}, form.DataGridView1.Rows(1).Cells.Cast(Of DataGridViewCell).Select(Function(c) CStr(c.Value)))
             form.DataGridView1.Rows(0).Selected = True
             form.Button3.PerformClick()
 
-            Assert.Equal("localhost", form.TextBox_ServerNanme.Text)
-            Assert.Equal("localhost", form.GetServerNanme)
+            Assert.Equal("localhost\SQLEXPRESS", form.TextBox_ServerNanme.Text)
+            Assert.Equal("localhost\SQLEXPRESS", form.GetServerNanme)
             Assert.NotEqual("", form.GetServerAdress)
             Assert.Equal(0, form.Panel_服务器设置.Left)
         End Using
@@ -53,7 +57,7 @@ Public Class DialogTests
 
     ''' <summary>
     ''' Builds the dialog the way its constructor does once its key check has passed: base Form
-    ''' constructor, field values, InitializeComponent and its Load handler, then waits for the
+    ''' constructor, field values, InitializeComponent, its Load and FormClosing handlers, then waits for the
     ''' server scan that Load starts.
     ''' </summary>
     Friend Shared Function DialogBehindItsCheck() As SelectSqlserverDialog
@@ -67,6 +71,7 @@ Public Class DialogTests
         Next
         type.GetMethod("InitializeComponent", flags).Invoke(dialog, Nothing)
         AddHandler dialog.Load, CType([Delegate].CreateDelegate(GetType(EventHandler), dialog, "sqlserverlist_Load"), EventHandler)
+        AddHandler dialog.FormClosing, CType([Delegate].CreateDelegate(GetType(FormClosingEventHandler), dialog, "Form_数据库选择_FormClosing"), FormClosingEventHandler)
         dialog.Show()
         ' Load starts the server scan on its own thread; let its invoked steps finish first.
         PumpMessagesUntil(Function() Not dialog.PictureBox1.Visible)

@@ -1,3 +1,7 @@
+Imports System.Net
+Imports System.Net.Sockets
+Imports System.Reflection
+
 <Collection("sqlserver")>
 Public Class SqlserverDialogConnectionTests
     Private ReadOnly _server As SqlServerFixture
@@ -21,5 +25,23 @@ Public Class SqlserverDialogConnectionTests
     Public Sub ConnectionTestShowsSuccessAndFailure()
         Assert.StartsWith("服务器连接成功!", Test("secret"))
         Assert.StartsWith("服务器连接失败!", Test("wrong"))
+    End Sub
+
+    <Fact>
+    Public Sub ClosingTheDialogStopsAWaitingConnectionTest()
+        ' A listener that accepts and never answers keeps the connection test waiting.
+        Dim silent As New TcpListener(IPAddress.Loopback, 0)
+        silent.Start()
+        Using dialog = DialogTests.DialogBehindItsCheck()
+            dialog.TextBox_服务器地址.Text = "127.0.0.1," & CType(silent.LocalEndpoint, IPEndPoint).Port
+            dialog.Button4.PerformClick()
+            DialogTests.PumpMessagesUntil(Function() silent.Pending())
+            Dim connectionTest = CType(GetType(lh_SqlServerSelect.SelectSqlserverDialog).GetField("xth", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(dialog), Threading.Thread)
+            dialog.Close()
+            ' A test left running invokes on the closed dialog when its wait ends, and that
+            ' exception ends the program.
+            Assert.True(connectionTest.Join(5000))
+        End Using
+        silent.Stop()
     End Sub
 End Class

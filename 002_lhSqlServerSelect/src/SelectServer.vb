@@ -113,11 +113,17 @@ Public Class SelectServer
                 For select_ As Integer = 0 To type_.table.Rows.Count - 1 ' 行数
                     Dim tempText(1) As String
                     tempText(0) = type_.table.Rows(select_).Item(0).ToString
+                    If type_.table.Rows(select_).Item(1).ToString <> "" Then tempText(0) &= "\" & type_.table.Rows(select_).Item(1).ToString
 
                     Dim t As String
                     ' Item(0) is the enumerated server name; it is resolved by DNS and only the
-                    ' first address is kept for the IP column.
-                    t = Net.Dns.GetHostAddresses(type_.table.Rows(select_).Item(0).ToString).First.ToString
+                    ' first address is kept for the IP column. A name that does not resolve keeps
+                    ' its row with an empty IP.
+                    Try
+                        t = Net.Dns.GetHostAddresses(type_.table.Rows(select_).Item(0).ToString).First.ToString
+                    Catch ex As Net.Sockets.SocketException
+                        t = ""
+                    End Try
                     tempText(1) = t
 
                     Me.DataGridView1.Rows.Add(tempText)

@@ -38,6 +38,7 @@ Public Class SelectSqlserverDialog
 
     Private panel_mover As velbevex.form.panel.panel_scroll
     Private VThread As Thread
+    Private xth As Thread
     Private Sub sqlserverlist_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
         ReadSeting()
@@ -68,6 +69,7 @@ Public Class SelectSqlserverDialog
         Timer1.Enabled = True
 
 
+        If Not IsNothing(VThread) Then VThread.Abort()
         VThread = New Thread(New ThreadStart(AddressOf Me.InitailData))
         VThread.SetApartmentState(ApartmentState.STA)
         VThread.Start()
@@ -241,7 +243,7 @@ Public Class SelectSqlserverDialog
 
     Private Sub Button4_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button4.Click
         If String.IsNullOrWhiteSpace(TextBox_服务器地址.Text) Then Return
-        Dim xth = New Thread(New ThreadStart(AddressOf chulishi))
+        xth = New Thread(New ThreadStart(AddressOf chulishi))
         Label_server_info.Text = "正在检测是否可连接请稍等......."
         xth.Start()
     End Sub
@@ -317,6 +319,7 @@ Public Class SelectSqlserverDialog
             VThread.Abort()
 
         End If
+        If Not IsNothing(xth) Then xth.Abort()
     End Sub
 
     Private Sub Form_数据库选择_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed

@@ -13,6 +13,7 @@ Class SqlHelper
     End Sub
     Public Sub New(ByVal connectionstring As String, Optional ByVal default_databasename As String = "")
         Me.default_connectionstring = connectionstring
+        If Not String.IsNullOrEmpty(default_databasename) Then Me.default_databasename = default_databasename
     End Sub
     Public Function sqlcmd(ByVal sqlcmda As String, Optional ByVal databasename As String = "") As Boolean
         Dim connectionString As String = Me.default_connectionstring
@@ -111,6 +112,8 @@ Class SqlHelper
                 nowconn.Close()
             End If
             MsgBox(ex.Message)
+        Finally
+            nowconn.Dispose()
         End Try
     End Function
     Public Function sqlcmd_Scalar(ByVal sqlcomd As String, Optional ByVal devale As String = "") As String
@@ -127,18 +130,19 @@ Class SqlHelper
         Catch ex As Exception
             If nowconn.State = ConnectionState.Open Then nowconn.Close()
             MsgBox(ex.Message)
+        Finally
+            nowconn.Dispose()
         End Try
     End Function
     ''' <summary>
-    ''' The caller owns the open reader. No CommandBehavior is passed, so closing the reader leaves
-    ''' its connection open.
+    ''' The caller owns the open reader; closing it closes its connection.
     ''' </summary>
     Public Function getred(ByVal sqlcomd As String) As SqlClient.SqlDataReader
         Dim nowconn As New SqlClient.SqlConnection(Me.default_connectionstring)
         Using SQLCMD As New SqlClient.SqlCommand(sqlcomd, nowconn)
             Try
                 nowconn.Open()
-                Dim sqlreder = SQLCMD.ExecuteReader()
+                Dim sqlreder = SQLCMD.ExecuteReader(CommandBehavior.CloseConnection)
                 Return sqlreder
             Catch ex As Exception
                 If nowconn.State = ConnectionState.Open Then nowconn.Close()
