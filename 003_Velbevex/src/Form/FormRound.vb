@@ -25,6 +25,7 @@ Public Class FormRound
         ' Closing the figure joins the corner arcs with straight edges.
         pa.CloseAllFigures()
         _from.Region = New Region(pa)
+        g.Dispose()
 
     End Sub
 

@@ -62,15 +62,14 @@ Public Class ToExcel
         sw.WriteLine(strHTML)
         strHTML = ""
         For k = 0 To m_DataView.Rows.Count - 1
-            ' Column 0 is written as it stands; the line break and tab replacement below
-            ' applies only from column 1 on.
+            ' Column 0 gets the same line break and tab replacement as the columns below.
             If m_DataView.Columns(0).Visible Then
                 ' An empty cell becomes a single space, so every line keeps the same number of
                 ' fields as the header.
                 If m_DataView.Rows(k).Cells(0).Value Is Nothing Then
                     strHTML &= Convert.ToString(" ") & Convert.ToChar(9)
                 Else
-                    strHTML &= m_DataView.Rows(k).Cells(0).Value.ToString & Convert.ToChar(9)
+                    strHTML &= m_DataView.Rows(k).Cells(0).Value.ToString.Replace(vbCrLf, " ").Replace(vbTab, " ") & Convert.ToChar(9)
                 End If
             End If
 

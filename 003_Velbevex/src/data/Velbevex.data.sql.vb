@@ -51,7 +51,7 @@ Public Class sql
             Catch ex As Exception
                 Try
                     Dim errtext As String = vbCrLf & vbCrLf & vbCrLf & vbCrLf
-                    errtext = "Sql error：" + ex.Message + vbCrLf + ex.InnerException.TargetSite.Name + vbCrLf + ex.InnerException.StackTrace
+                    errtext = "Sql error：" + ex.Message + vbCrLf + If(ex.InnerException, ex).TargetSite.Name + vbCrLf + If(ex.InnerException, ex).StackTrace
                     My.Computer.FileSystem.WriteAllText(Application.StartupPath + "\log.txt", errtext, True)
                     Return False
                 Catch aaa As Exception
@@ -146,7 +146,7 @@ Public Class sql
         Catch ex As Exception
             Try
                 Dim errtext As String = vbCrLf & vbCrLf & vbCrLf & vbCrLf
-                errtext = "Sql error：" + ex.Message + vbCrLf + ex.InnerException.TargetSite.Name + vbCrLf + ex.InnerException.StackTrace
+                errtext = "Sql error：" + ex.Message + vbCrLf + If(ex.InnerException, ex).TargetSite.Name + vbCrLf + If(ex.InnerException, ex).StackTrace
                 My.Computer.FileSystem.WriteAllText(Application.StartupPath + "\log.txt", errtext, True)
                 Return ""
             Catch aaa As Exception
