@@ -25,93 +25,91 @@ Public Class Xml_Config
             ' A new document gets only the declaration here. The root element is added below, so
             ' DocumentElement is never Nothing after the constructor, which always saves and so
             ' creates the file on first run.
-            Dim nowroot = Me._xml.CreateXmlDeclaration("1.0", "utf-8", Nothing)
-            Me._xml.AppendChild(nowroot)
+            Me._xml.AppendChild(Me._xml.CreateXmlDeclaration("1.0", "utf-8", Nothing))
         End If
         If IsNothing(_xml.DocumentElement) Then
-            Dim nowsignalroot = _xml.CreateElement("root")
-            Me._xml.AppendChild(nowsignalroot)
+            Me._xml.AppendChild(_xml.CreateElement("root"))
         End If
 
         Me._xml.Save(Me._xmlfilename)
     End Sub
     Public Sub Write(ByVal groupby As String, ByVal content As String)
         ' "connection/default" means root, then connection, then default.
-        Dim tbngb = groupby.Split("/"c)
-        Dim nowtbee = Me._xml.DocumentElement
+        Dim segments = groupby.Split("/"c)
+        Dim node = Me._xml.DocumentElement
 
 
-        For Each tbg In tbngb
+        For Each segment In segments
             ' GetElementsByTagName searches all descendants, not only children, so the first match
             ' at any depth is used.
-            Dim findtm As XmlNodeList = nowtbee.GetElementsByTagName(tbg)
+            Dim matches As XmlNodeList = node.GetElementsByTagName(segment)
             ' A missing segment is created as a child, and later segments are built under it.
-            If findtm.Count <= 0 AndAlso IsNothing(findtm(0)) Then
-                Dim nowit = _xml.CreateElement(tbg)
-                nowtbee.AppendChild(nowit)
-                nowtbee = nowit
+            If matches.Count <= 0 AndAlso IsNothing(matches(0)) Then
+                Dim child = _xml.CreateElement(segment)
+                node.AppendChild(child)
+                node = child
             Else
-                nowtbee = findtm(0)
+                node = matches(0)
             End If
         Next
-        nowtbee.InnerText = content
+        node.InnerText = content
         _xml.Save(Me._xmlfilename)
     End Sub
     Public Sub Write_Attribute(ByVal groupby As String, ByVal AttributeName As String, ByVal content As String)
-        Dim tbngb = groupby.Split("/"c)
-        Dim nowtbee = Me._xml.DocumentElement
+        Dim segments = groupby.Split("/"c)
+        Dim node = Me._xml.DocumentElement
 
-        For Each tbg In tbngb
-            Dim findtm As XmlNodeList = nowtbee.GetElementsByTagName(tbg)
-            If findtm.Count <= 0 AndAlso IsNothing(findtm(0)) Then
-                Dim nowit = _xml.CreateElement(tbg)
-                nowtbee.AppendChild(nowit)
-                nowtbee = nowit
+        For Each segment In segments
+            Dim matches As XmlNodeList = node.GetElementsByTagName(segment)
+            If matches.Count <= 0 AndAlso IsNothing(matches(0)) Then
+                Dim child = _xml.CreateElement(segment)
+                node.AppendChild(child)
+                node = child
             Else
-                nowtbee = findtm(0)
+                node = matches(0)
             End If
         Next
-        If Not IsNothing(nowtbee.Attributes(AttributeName)) Then
-            nowtbee.Attributes(AttributeName).Value = content
+        If Not IsNothing(node.Attributes(AttributeName)) Then
+            node.Attributes(AttributeName).Value = content
         Else
-            nowtbee.SetAttribute(AttributeName, content)
+            node.SetAttribute(AttributeName, content)
         End If
 
         _xml.Save(Me._xmlfilename)
 
     End Sub
     Public Function Read(ByVal groupby As String, Optional ByVal defaultvales As String = "") As String
-        Dim tbngb = groupby.Split("/"c)
-        Dim nowtbee = Me._xml.DocumentElement
-        For Each tbg In tbngb
-            Dim findtm As XmlNodeList = nowtbee.GetElementsByTagName(tbg)
+        Dim segments = groupby.Split("/"c)
+        Dim node = Me._xml.DocumentElement
+        For Each segment In segments
+            Dim matches As XmlNodeList = node.GetElementsByTagName(segment)
 
-            If findtm.Count > 0 AndAlso Not IsNothing(findtm(0)) Then
-                nowtbee = findtm(0)
+            If matches.Count > 0 AndAlso Not IsNothing(matches(0)) Then
+                node = matches(0)
             Else
                 ' A missing segment returns the default, and nothing is created or saved.
                 Return defaultvales
             End If
         Next
-        Return nowtbee.InnerText
+        Return node.InnerText
 
     End Function
     Public Function Read_Attribute(ByVal groupby As String, ByVal AttributesName As String, Optional ByVal defaultvales As String = "") As String
-        Dim tbngb = groupby.Split("/"c)
-        Dim nowtbee = Me._xml.DocumentElement
-        For Each tbg In tbngb
-            Dim findtm As XmlNodeList = nowtbee.GetElementsByTagName(tbg)
+        Dim segments = groupby.Split("/"c)
+        Dim node = Me._xml.DocumentElement
+        For Each segment In segments
+            Dim matches As XmlNodeList = node.GetElementsByTagName(segment)
 
-            If findtm.Count > 0 AndAlso Not IsNothing(findtm(0)) Then
-                nowtbee = findtm(0)
+            If matches.Count > 0 AndAlso Not IsNothing(matches(0)) Then
+                node = matches(0)
             Else
                 Return defaultvales
             End If
         Next
-        If IsNothing(nowtbee.Attributes(AttributesName)) Then
+        If IsNothing(node.Attributes(AttributesName)) Then
             Return defaultvales
         Else
-            Return nowtbee.Attributes(AttributesName).Value
+            Return node.Attributes(AttributesName).Value
         End If
     End Function
     Public Property XmlDocument As XmlDocument
@@ -128,13 +126,10 @@ Public Class Xml_Config
         Get
             ' The value is stored encoded under connection/<name>; the setter writes only the
             ' encoded text.
-            Dim texstr = Read("connection/" & connanme)
-            texstr = security.DesCipher.Decode(texstr, "")
-            Return texstr
+            Return security.DesCipher.Decode(Read("connection/" & connanme), "")
         End Get
         Set(value As String)
-            Dim texstr = security.DesCipher.Encode(value, "")
-            Write("connection/" & connanme, texstr)
+            Write("connection/" & connanme, security.DesCipher.Encode(value, ""))
             Me._xml.Save(Me._xmlfilename)
         End Set
     End Property
