@@ -27,7 +27,7 @@ Public Class ExecuteSqlFile
                     Dim pwd As String = xmlDoc.SelectSingleNode("ServerConfig/PassWord").InnerText
                     Dim server As String = xmlDoc.SelectSingleNode("ServerConfig/ServerName").InnerText
                     Dim database As String = xmlDoc.SelectSingleNode("ServerConfig/DataBase").InnerText
-                    default_connectionstring = Convert.ToString(Convert.ToString(Convert.ToString(Convert.ToString("server = ") & server & ";uid = ") & id & ";pwd = ") & pwd & ";database = ") & database
+                    default_connectionstring = "server = " & server & ";uid = " & id & ";pwd = " & pwd & ";database = " & database
 
                 Catch ex As Exception
                     Throw ex

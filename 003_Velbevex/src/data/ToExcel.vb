@@ -41,7 +41,7 @@ Public Class ToExcel
             File.Delete(strName)
         End If
 
-        Dim strHTML As String = ""
+        Dim strLine As String = ""
         Dim fs As New FileStream(strName, FileMode.OpenOrCreate, FileAccess.Write)
         Dim sw As New StreamWriter(fs, Encoding.Unicode)
         Dim i As Integer
@@ -53,23 +53,23 @@ Public Class ToExcel
             If m_DataView.Columns(i).Visible Then
                 ' Each value, header included, is followed by a tab, so every line ends with a
                 ' trailing tab.
-                strHTML &= m_DataView.Columns(i).HeaderText.ToString & Convert.ToChar(9)
+                strLine &= m_DataView.Columns(i).HeaderText.ToString & vbTab
 
             End If
 
         Next
 
-        sw.WriteLine(strHTML)
-        strHTML = ""
+        sw.WriteLine(strLine)
+        strLine = ""
         For k = 0 To m_DataView.Rows.Count - 1
             ' Column 0 gets the same line break and tab replacement as the columns below.
             If m_DataView.Columns(0).Visible Then
                 ' An empty cell becomes a single space, so every line keeps the same number of
                 ' fields as the header.
                 If m_DataView.Rows(k).Cells(0).Value Is Nothing Then
-                    strHTML &= Convert.ToString(" ") & Convert.ToChar(9)
+                    strLine &= " " & vbTab
                 Else
-                    strHTML &= m_DataView.Rows(k).Cells(0).Value.ToString.Replace(vbCrLf, " ").Replace(vbTab, " ") & Convert.ToChar(9)
+                    strLine &= m_DataView.Rows(k).Cells(0).Value.ToString.Replace(vbCrLf, " ").Replace(vbTab, " ") & vbTab
                 End If
             End If
 
@@ -77,9 +77,8 @@ Public Class ToExcel
             For j = 1 To m_DataView.Columns.Count - 1
                 If m_DataView.Columns(j).Visible Then
                     If m_DataView.Rows(k).Cells(j).Value Is Nothing Then
-                        strHTML &= Convert.ToString(" ") & Convert.ToChar(9)
+                        strLine &= " " & vbTab
                     Else
-                        str = ""
                         str = m_DataView.Rows(k).Cells(j).Value.ToString
                         ' Only the CR LF pair is replaced; a lone CR or LF passes through and
                         ' splits the row in the file.
@@ -92,15 +91,15 @@ Public Class ToExcel
                             str = str.Replace(vbTab, " ")
                         End If
 
-                        strHTML &= str & Convert.ToChar(9)
+                        strLine &= str & vbTab
                     End If
                 End If
 
             Next
 
 
-            sw.WriteLine(strHTML)
-            strHTML = ""
+            sw.WriteLine(strLine)
+            strLine = ""
         Next
         ' Closing the writer flushes its buffered text; without it the end of the file can be
         ' lost.
@@ -123,7 +122,7 @@ Public Class ToExcel
                 File.Delete(strName)
             End If
 
-            Dim strHTML As String = ""
+            Dim strLine As String = ""
             Dim fs As New FileStream(strName, FileMode.OpenOrCreate, FileAccess.Write)
             Dim sw As New StreamWriter(fs, Encoding.Unicode)
             Dim i As Integer
@@ -132,18 +131,17 @@ Public Class ToExcel
             Dim str As String
 
             For i = 0 To m_DataTable.Columns.Count - 1
-                strHTML &= m_DataTable.Columns(i).Caption.ToString & Convert.ToChar(9)
+                strLine &= m_DataTable.Columns(i).Caption.ToString & vbTab
             Next
-            sw.WriteLine(strHTML)
-            strHTML = ""
+            sw.WriteLine(strLine)
+            strLine = ""
             For k = 0 To m_DataTable.Rows.Count - 1
                 For j = 0 To m_DataTable.Columns.Count - 1
                     ' A database null is DBNull rather than Nothing, so it takes the Else path and
                     ' is written as an empty string.
                     If m_DataTable.Rows(k).ItemArray(j) Is Nothing Then
-                        strHTML &= Convert.ToString(" ") & Convert.ToChar(9)
+                        strLine &= " " & vbTab
                     Else
-                        str = ""
                         str = m_DataTable.Rows(k).ItemArray(j).ToString
                         If str.IndexOf(vbCrLf) >= 0 Then
                             str = str.Replace(vbCrLf, " ")
@@ -152,11 +150,11 @@ Public Class ToExcel
                             str = str.Replace(vbTab, " ")
                         End If
 
-                        strHTML &= str & Convert.ToChar(9)
+                        strLine &= str & vbTab
                     End If
                 Next
-                sw.WriteLine(strHTML)
-                strHTML = ""
+                sw.WriteLine(strLine)
+                strLine = ""
             Next
 
             sw.Close()

@@ -38,10 +38,10 @@ Public Class sql
     Public Function sqlcmd(sqlcmda As String, Optional databasename As String = "") As Boolean ''sql执行
         Dim tem_connectionstring As String = Me.default_connectionstring
         If Not String.IsNullOrEmpty(databasename) Then tem_connectionstring = tem_connectionstring.Replace(Me.default_databasename, databasename)
-        Using Sqlconnerction As New SqlConnection(tem_connectionstring)
-            Dim comm As New SqlCommand(sqlcmda, Sqlconnerction)
+        Using sqlconn As New SqlConnection(tem_connectionstring)
+            Dim comm As New SqlCommand(sqlcmda, sqlconn)
             Try
-                Sqlconnerction.Open()
+                sqlconn.Open()
                 Dim i As Integer = comm.ExecuteNonQuery()
                 If i > 0 Then
                     Return True
@@ -54,7 +54,7 @@ Public Class sql
                     errtext = "Sql error：" + ex.Message + vbCrLf + If(ex.InnerException, ex).TargetSite.Name + vbCrLf + If(ex.InnerException, ex).StackTrace
                     My.Computer.FileSystem.WriteAllText(Application.StartupPath + "\log.txt", errtext, True)
                     Return False
-                Catch aaa As Exception
+                Catch
                 End Try
             End Try
         End Using
@@ -149,7 +149,7 @@ Public Class sql
                 errtext = "Sql error：" + ex.Message + vbCrLf + If(ex.InnerException, ex).TargetSite.Name + vbCrLf + If(ex.InnerException, ex).StackTrace
                 My.Computer.FileSystem.WriteAllText(Application.StartupPath + "\log.txt", errtext, True)
                 Return ""
-            Catch aaa As Exception
+            Catch
                 Return ""
             End Try
         End Try
@@ -588,10 +588,10 @@ Public Class sql
 
     Public Function IsTableExists(TableName As String) As Boolean
         Dim sqlcomd As String = "select name from sysobjects where xtype='U' AND name='" & TableName.Replace("'", "''") & "'"
-        Dim datareder As SqlDataReader
-        datareder = Me.ExecuteReader(sqlcomd)
-        Using datareder
-            If Not IsNothing(datareder) And datareder.HasRows Then
+        Dim datareader As SqlDataReader
+        datareader = Me.ExecuteReader(sqlcomd)
+        Using datareader
+            If Not IsNothing(datareader) And datareader.HasRows Then
                 Return True
             Else
                 Return False

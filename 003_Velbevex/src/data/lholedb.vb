@@ -13,7 +13,6 @@ Public Class lholedb
     ''' </summary>
     Private Shared ls_connstring As String = "Provider=Microsoft.Jet.OLEDB.4.0;Data Source={0}; Jet OLEDB:Database Password={1};"
     Public Shared Sub Setconnection(ByVal datafilename As String, ByVal passwrod As String)
-        Dim connstring As String = "Provider=Microsoft.Jet.OLEDB.4.0;Data Source={0}; Jet OLEDB:Database Password={1};"
         ' File name and password are inserted verbatim.
         ls_connstring = String.Format(connstring, datafilename, passwrod)
     End Sub
@@ -68,11 +67,11 @@ Public Class lholedb
             conn.Open()
             Dim reader As OleDbDataReader = com.ExecuteReader
             Dim Flag As Boolean = False
-            If (IsNothing(reader) = True) Then GoTo d
+            If (IsNothing(reader) = True) Then GoTo close_reader
 
             ' True means the query returned at least one row; errors also give False.
             Flag = reader.HasRows()
-d:          reader.Close()
+close_reader: reader.Close()
             conn.Close()
             Return Flag
 
@@ -154,7 +153,6 @@ d:          reader.Close()
     ''' </summary>
     Public Shared Function InsertData(ByVal sqlcmd As String) As Boolean
         Dim conn As New OleDbConnection(ls_connstring)
-        Dim reader As OleDbDataReader = Nothing
         Try
             conn.Open()
             Dim com As New OleDbCommand(sqlcmd, conn)
@@ -183,7 +181,6 @@ d:          reader.Close()
     ''' </summary>
     Public Shared Function InsertData(ByVal datafilename As String, ByVal passwrod As String, ByVal tablename As String, ByVal DataColumns() As String, ByVal DataValues() As String) As Boolean
         Dim conn As New OleDbConnection(String.Format(connstring, datafilename, passwrod))
-        Dim reader As OleDbDataReader = Nothing
         Try
             conn.Open()
             Dim sqlcmd As String = ""

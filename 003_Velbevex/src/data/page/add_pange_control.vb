@@ -22,7 +22,7 @@ Namespace data.page
         ''' restore_selected.
         ''' </summary>
         Private _row_selected_index As Integer = 0
-        Private _filst_row_index As Integer = 0
+        Private _first_row_index As Integer = 0
 
         ''' <summary>
         ''' The display control must expose a settable public DataSource property, since it is set
@@ -124,12 +124,12 @@ Namespace data.page
             ' Only an exact DataGridView matches; a subclass is skipped because the types are
             ' compared with Is.
             If _ShowControl.GetType Is GetType(DataGridView) Then
-                Dim _ShowControl2 As DataGridView = _ShowControl
+                Dim grid As DataGridView = _ShowControl
                 ' Only the first selected row is kept, which suits the single-row selection set by
                 ' IntDataGridview.
-                If _ShowControl2.SelectedRows.Count > 0 Then
-                    _row_selected_index = _ShowControl2.SelectedRows.Item(0).Index()
-                    _filst_row_index = _ShowControl2.FirstDisplayedScrollingRowIndex
+                If grid.SelectedRows.Count > 0 Then
+                    _row_selected_index = grid.SelectedRows.Item(0).Index()
+                    _first_row_index = grid.FirstDisplayedScrollingRowIndex
                 End If
 
 
@@ -138,14 +138,14 @@ Namespace data.page
         End Sub
         Public Sub restore_selected()
             If _ShowControl.GetType Is GetType(DataGridView) Then
-                Dim _Showcontrol3 As DataGridView = _ShowControl
+                Dim grid As DataGridView = _ShowControl
                 ' Reuse the old positions only if both rows exist on the new page; otherwise
                 ' select the last row, e.g. row 18 saved and 5 rows loaded selects row 4.
-                If (_Showcontrol3.Rows.Count - 1 >= _row_selected_index And _Showcontrol3.Rows.Count - 1 >= _filst_row_index) Then
-                    _Showcontrol3.Rows(_row_selected_index).Selected = True
-                    _Showcontrol3.FirstDisplayedScrollingRowIndex = _filst_row_index
+                If (grid.Rows.Count - 1 >= _row_selected_index And grid.Rows.Count - 1 >= _first_row_index) Then
+                    grid.Rows(_row_selected_index).Selected = True
+                    grid.FirstDisplayedScrollingRowIndex = _first_row_index
                 Else
-                    If _Showcontrol3.Rows.Count > 0 Then _Showcontrol3.Rows(_Showcontrol3.Rows.Count - 1).Selected = True
+                    If grid.Rows.Count > 0 Then grid.Rows(grid.Rows.Count - 1).Selected = True
                 End If
 
             End If
