@@ -100,17 +100,17 @@ Public Class Date_
             ' A ShowType outside 0 to 5 matches no case, so the label is never updated.
             Select Case VShowType
                 Case 5
-                    Vlabel.Text = VheadContent & Vs_year.ToString & "-" & Vs_month.ToString & "-" & Vs_dd.ToString & " " & Vs_hh.ToString & ":" & Vs_mm.ToString & ":" & Vs_ss.ToString & VFootContent
+                    Vlabel.Text = VheadContent & Vs_year & "-" & Vs_month & "-" & Vs_dd & " " & Vs_hh & ":" & Vs_mm & ":" & Vs_ss & VFootContent
                 Case 4
-                    Vlabel.Text = VheadContent & Vs_month.ToString & "-" & Vs_dd.ToString & " " & Vs_hh.ToString & ":" & Vs_mm.ToString & ":" & Vs_ss.ToString & VFootContent
+                    Vlabel.Text = VheadContent & Vs_month & "-" & Vs_dd & " " & Vs_hh & ":" & Vs_mm & ":" & Vs_ss & VFootContent
                 Case 3
-                    Vlabel.Text = VheadContent & Vs_dd.ToString & " " & Vs_hh.ToString & ":" & Vs_mm.ToString & ":" & Vs_ss.ToString & VFootContent
+                    Vlabel.Text = VheadContent & Vs_dd & " " & Vs_hh & ":" & Vs_mm & ":" & Vs_ss & VFootContent
                 Case 2
-                    Vlabel.Text = VheadContent & Vs_hh.ToString & ":" & Vs_mm.ToString & ":" & Vs_ss.ToString & VFootContent
+                    Vlabel.Text = VheadContent & Vs_hh & ":" & Vs_mm & ":" & Vs_ss & VFootContent
                 Case 1
-                    Vlabel.Text = VheadContent & Vs_mm.ToString & ":" & Vs_ss.ToString & VFootContent
+                    Vlabel.Text = VheadContent & Vs_mm & ":" & Vs_ss & VFootContent
                 Case 0
-                    Vlabel.Text = VheadContent & Vs_ss.ToString & VFootContent
+                    Vlabel.Text = VheadContent & Vs_ss & VFootContent
             End Select
         End Sub
         ''' <summary>

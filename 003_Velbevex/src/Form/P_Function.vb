@@ -4,9 +4,9 @@ Imports System.Windows.Forms
 Namespace Form
     Public Class TextBox_
         Public Shared Sub SetTextBox(ByVal textbox As TextBox, ByVal lx As Integer)
-            AddHandler textbox.TextChanged, AddressOf Texechinged
+            AddHandler textbox.TextChanged, AddressOf TextBox_TextChanged
         End Sub
-        Private Shared Sub Texechinged(ByVal sender As Object, ByVal e As EventArgs)
+        Private Shared Sub TextBox_TextChanged(ByVal sender As Object, ByVal e As EventArgs)
             Dim box = DirectCast(sender, TextBox)
             Console.WriteLine(box.Text)
             ' Assigning Text here raises TextChanged again. The second pass matches its own

@@ -18,7 +18,6 @@ Public Class DesCipher
         Dim vector() As Byte = Encoding.UTF8.GetBytes(_IV)
         Dim desProvider As New DESCryptoServiceProvider
 
-        Dim keysize As Integer = desProvider.KeySize
         Dim ms As New MemoryStream()
 
         Dim cs As New CryptoStream(ms, desProvider.CreateEncryptor(key, vector), CryptoStreamMode.Write)
@@ -62,8 +61,7 @@ Public Class DesCipher
         Dim cs As New CryptoStream(ms, desProvider.CreateDecryptor(key, vector), CryptoStreamMode.Read)
 
         Dim sr As New StreamReader(cs)
-        Dim bj As String = sr.ReadToEnd()
-        Return bj
+        Return sr.ReadToEnd()
     End Function
 
 

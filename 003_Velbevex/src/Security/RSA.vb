@@ -7,8 +7,8 @@ Namespace Security
 Public Class RSA
 
     Public Shared Function GetRsaKey(Optional ByVal jiami As Integer = 2048) As String()
-        Dim rsaCryptoServiceProvider__1 As New RSACryptoServiceProvider(jiami)
-        Return New String() {rsaCryptoServiceProvider__1.ToXmlString(True), rsaCryptoServiceProvider__1.ToXmlString(False)}
+        Dim rsaProvider As New RSACryptoServiceProvider(jiami)
+        Return New String() {rsaProvider.ToXmlString(True), rsaProvider.ToXmlString(False)}
     End Function
     Public Shared Function GetSignHash(ByVal key As String, ByVal content As String) As String
         ' 生成签名
@@ -22,8 +22,7 @@ Public Class RSA
         ' 验证签名
         Dim myRSA = New RSACryptoServiceProvider()
         myRSA.FromXmlString(key)
-        Dim flag = myRSA.VerifyData(System.Text.Encoding.UTF8.GetBytes(content), New MD5CryptoServiceProvider(), Convert.FromBase64String(hash))
-        Return flag
+        Return myRSA.VerifyData(System.Text.Encoding.UTF8.GetBytes(content), New MD5CryptoServiceProvider(), Convert.FromBase64String(hash))
     End Function
 
 

@@ -43,8 +43,7 @@ Public Class Serialization
         Dim buf() As Byte = Convert.FromBase64String(VContent)
         ms.Write(buf, 0, buf.Length)
         ms.Position = 0
-        Dim obj As Object = binary_formatter.Deserialize(ms)
-        Return obj
+        Return binary_formatter.Deserialize(ms)
     End Function
     Public Shared Function XmlSerialization(ByVal VObject As Object) As String
         Dim ser As New Xml.Serialization.XmlSerializer(VObject.GetType)
@@ -61,8 +60,7 @@ Public Class Serialization
         Dim ms As New MemoryStream
         ms.Write(Content, 0, Content.Length)
         ms.Position = 0
-        Dim obj As Object = ser.Deserialize(ms)
-        Return obj
+        Return ser.Deserialize(ms)
     End Function
 
     Public Shared Function DataSerialization(ByVal VObject As Object) As String
@@ -80,8 +78,7 @@ Public Class Serialization
         Dim ms As New MemoryStream
         ms.Write(Content, 0, Content.Length)
         ms.Position = 0
-        Dim Rv As Object = Dcs.ReadObject(ms)
-        Return Rv
+        Return Dcs.ReadObject(ms)
     End Function
 
 End Class

@@ -19,8 +19,8 @@ Public Class ServiceHost
         Return String.Empty
     End Function
     Public Sub SetServerEndpointAddress(EndpointName As String, address As String)
-        Dim configuration1 As System.Configuration.Configuration = ConfigurationManager.OpenExeConfiguration(ConfigurationUserLevel.None)
-        Dim sect As ServicesSection = TryCast(configuration1.GetSection("system.serviceModel/services"), ServicesSection)
+        Dim config As System.Configuration.Configuration = ConfigurationManager.OpenExeConfiguration(ConfigurationUserLevel.None)
+        Dim sect As ServicesSection = TryCast(config.GetSection("system.serviceModel/services"), ServicesSection)
         For Each scElement As ServiceElement In sect.Services
             For Each seElement As ServiceEndpointElement In scElement.Endpoints
                 If seElement.Name = EndpointName Then
@@ -29,7 +29,7 @@ Public Class ServiceHost
                 End If
             Next
         Next
-        configuration1.Save(ConfigurationSaveMode.Modified)
+        config.Save(ConfigurationSaveMode.Modified)
         ConfigurationManager.RefreshSection("system.serviceModel")
     End Sub
     Public Function GetClientEndpointAddress(endpointName As String) As String
@@ -42,8 +42,8 @@ Public Class ServiceHost
         Return String.Empty
     End Function
     Public Sub SetClientEndpointAddress(endpointName As String, address As String)
-        Dim configuration1 As System.Configuration.Configuration = ConfigurationManager.OpenExeConfiguration(ConfigurationUserLevel.None)
-        Dim sect As ClientSection = TryCast(configuration1.GetSection("system.serviceModel/client"), ClientSection)
+        Dim config As System.Configuration.Configuration = ConfigurationManager.OpenExeConfiguration(ConfigurationUserLevel.None)
+        Dim sect As ClientSection = TryCast(config.GetSection("system.serviceModel/client"), ClientSection)
         For Each seElement As ChannelEndpointElement In sect.Endpoints
             If seElement.Name <> endpointName Then
                 Continue For
@@ -51,7 +51,7 @@ Public Class ServiceHost
             seElement.Address = New Uri(address)
             Exit For
         Next
-        configuration1.Save(ConfigurationSaveMode.Modified)
+        config.Save(ConfigurationSaveMode.Modified)
         ConfigurationManager.RefreshSection("system.serviceModel")
     End Sub
 

@@ -10,16 +10,16 @@ Public Class CheckedListBox_
             Exit Sub
         End If
 
-        Dim obj1 As Object = VCheckListbox.SelectedItem
+        Dim item As Object = VCheckListbox.SelectedItem
         Dim i As Integer = VCheckListbox.SelectedIndex
         ' The check state is read before removal because removing the item drops it; it is
         ' restored at the new index.
-        Dim s2 As Boolean = VCheckListbox.GetItemChecked(i)
+        Dim isChecked As Boolean = VCheckListbox.GetItemChecked(i)
 
         VCheckListbox.Items.RemoveAt(i)
 
-        VCheckListbox.Items.Insert(i - 1, obj1)
-        VCheckListbox.SetItemChecked(i - 1, s2)
+        VCheckListbox.Items.Insert(i - 1, item)
+        VCheckListbox.SetItemChecked(i - 1, isChecked)
         VCheckListbox.SelectedIndex = i - 1
 
     End Sub
@@ -33,13 +33,13 @@ Public Class CheckedListBox_
         ElseIf VCheckListbox.SelectedIndex = VCheckListbox.Items.Count - 1 Then
             Exit Sub
         End If
-        Dim obj1 As Object = VCheckListbox.SelectedItem
+        Dim item As Object = VCheckListbox.SelectedItem
         Dim i As Integer = VCheckListbox.SelectedIndex
-        Dim s2 As Boolean = VCheckListbox.GetItemChecked(i)
+        Dim isChecked As Boolean = VCheckListbox.GetItemChecked(i)
 
         VCheckListbox.Items.RemoveAt(i)
-        VCheckListbox.Items.Insert(i + 1, obj1)
-        VCheckListbox.SetItemChecked(i + 1, s2)
+        VCheckListbox.Items.Insert(i + 1, item)
+        VCheckListbox.SetItemChecked(i + 1, isChecked)
         VCheckListbox.SelectedIndex = i + 1
 
     End Sub
