@@ -36,7 +36,7 @@ Public Class SqlserverDialogConnectionTests
             dialog.TextBox_服务器地址.Text = "127.0.0.1," & CType(silent.LocalEndpoint, IPEndPoint).Port
             dialog.Button4.PerformClick()
             DialogTests.PumpMessagesUntil(Function() silent.Pending())
-            Dim connectionTest = CType(GetType(lh_SqlServerSelect.SelectSqlserverDialog).GetField("xth", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(dialog), Threading.Thread)
+            Dim connectionTest = CType(GetType(lh_SqlServerSelect.SelectSqlserverDialog).GetField("ConnectionTestThread", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(dialog), Threading.Thread)
             dialog.Close()
             ' A test left running invokes on the closed dialog when its wait ends, and that
             ' exception ends the program.

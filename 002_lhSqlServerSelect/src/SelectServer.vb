@@ -115,16 +115,16 @@ Public Class SelectServer
                     tempText(0) = type_.table.Rows(select_).Item(0).ToString
                     If type_.table.Rows(select_).Item(1).ToString <> "" Then tempText(0) &= "\" & type_.table.Rows(select_).Item(1).ToString
 
-                    Dim t As String
+                    Dim ip As String
                     ' Item(0) is the enumerated server name; it is resolved by DNS and only the
                     ' first address is kept for the IP column. A name that does not resolve keeps
                     ' its row with an empty IP.
                     Try
-                        t = Net.Dns.GetHostAddresses(type_.table.Rows(select_).Item(0).ToString).First.ToString
+                        ip = Net.Dns.GetHostAddresses(type_.table.Rows(select_).Item(0).ToString).First.ToString
                     Catch ex As Net.Sockets.SocketException
-                        t = ""
+                        ip = ""
                     End Try
-                    tempText(1) = t
+                    tempText(1) = ip
 
                     Me.DataGridView1.Rows.Add(tempText)
                 Next

@@ -38,7 +38,7 @@ Public Class SelectSqlserverDialog
 
     Private panel_mover As velbevex.form.panel.panel_scroll
     Private VThread As Thread
-    Private xth As Thread
+    Private ConnectionTestThread As Thread
     Private Sub sqlserverlist_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
         ReadSeting()
@@ -243,9 +243,9 @@ Public Class SelectSqlserverDialog
 
     Private Sub Button4_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button4.Click
         If String.IsNullOrWhiteSpace(TextBox_服务器地址.Text) Then Return
-        xth = New Thread(New ThreadStart(AddressOf chulishi))
+        ConnectionTestThread = New Thread(New ThreadStart(AddressOf chulishi))
         Label_server_info.Text = "正在检测是否可连接请稍等......."
-        xth.Start()
+        ConnectionTestThread.Start()
     End Sub
 
     Public Sub chulishi()
@@ -319,7 +319,7 @@ Public Class SelectSqlserverDialog
             VThread.Abort()
 
         End If
-        If Not IsNothing(xth) Then xth.Abort()
+        If Not IsNothing(ConnectionTestThread) Then ConnectionTestThread.Abort()
     End Sub
 
     Private Sub Form_数据库选择_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed

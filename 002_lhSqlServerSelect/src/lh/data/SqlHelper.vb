@@ -142,8 +142,7 @@ Class SqlHelper
         Using SQLCMD As New SqlClient.SqlCommand(sqlcomd, nowconn)
             Try
                 nowconn.Open()
-                Dim sqlreder = SQLCMD.ExecuteReader(CommandBehavior.CloseConnection)
-                Return sqlreder
+                Return SQLCMD.ExecuteReader(CommandBehavior.CloseConnection)
             Catch ex As Exception
                 If nowconn.State = ConnectionState.Open Then nowconn.Close()
                 MsgBox("mk_" & ex.Message)
@@ -157,7 +156,7 @@ Class SqlHelper
         Dim sqlapd As New System.Data.SqlClient.SqlDataAdapter(sqlcomd, Me.default_connectionstring)
         Dim nowdt As New DataTable
         Try
-            Dim tablies = sqlapd.Fill(nowdt)
+            sqlapd.Fill(nowdt)
             Return nowdt
         Catch ex As Exception
             MsgBox("lh_a4:" & ex.Message)
@@ -173,9 +172,8 @@ Class SqlHelper
         Using nowconn As New SqlClient.SqlConnection(Me.default_connectionstring)
             Dim Apd As New SqlClient.SqlDataAdapter()
             Apd.SelectCommand = New SqlClient.SqlCommand(sqlcmd, nowconn)
-            Dim comdbd = New SqlClient.SqlCommandBuilder(Apd)
-            Dim updatein = Apd.Update(nowdatatable)
-            Return updatein
+            Dim commandBuilder = New SqlClient.SqlCommandBuilder(Apd)
+            Return Apd.Update(nowdatatable)
         End Using
     End Function
     ''' <summary>
@@ -241,8 +239,8 @@ Class SqlHelper
     Public Function GetServerInfo() As System.Data.DataTable
         ' The enumerator discovers SQL Server instances over the network. Columns: ServerName,
         ' InstanceName, IsClustered, Version.
-        Dim Abacus As System.Data.Sql.SqlDataSourceEnumerator = System.Data.Sql.SqlDataSourceEnumerator.Instance
-        Dim Table As System.Data.DataTable = Abacus.GetDataSources()
+        Dim instance As System.Data.Sql.SqlDataSourceEnumerator = System.Data.Sql.SqlDataSourceEnumerator.Instance
+        Dim Table As System.Data.DataTable = instance.GetDataSources()
         Return Table
     End Function
     Public Function Database_分离(ByVal databasename As String) As Boolean
