@@ -92,15 +92,15 @@ Public Class Computer_info
     Shared Function GetUserName() As String
         Try
             Dim userName_ As String = ""
-            Dim c As New ManagementClass("Win32_ComputerSystem")
-            Dim cc As ManagementObjectCollection = c.GetInstances
-            For Each i As ManagementObject In cc
+            Dim mc As New ManagementClass("Win32_ComputerSystem")
+            Dim moc As ManagementObjectCollection = mc.GetInstances
+            For Each mo As ManagementObject In moc
                 ' UserName is null when no one is logged on interactively, so ToString throws and
                 ' the result is "unknow".
-                userName_ = i("UserName").ToString
+                userName_ = mo("UserName").ToString
             Next
-            cc = Nothing
-            c = Nothing
+            moc = Nothing
+            mc = Nothing
             Return userName_
         Catch ex As Exception
             Return "unknow"
@@ -111,13 +111,13 @@ Public Class Computer_info
     Shared Function GetSystemType() As String
         Try
             Dim SystemType_ As String = ""
-            Dim c As New ManagementClass("Win32_ComputerSystem")
-            Dim cc As ManagementObjectCollection = c.GetInstances
-            For Each i As ManagementObject In cc
-                SystemType_ = i("SystemType").ToString
+            Dim mc As New ManagementClass("Win32_ComputerSystem")
+            Dim moc As ManagementObjectCollection = mc.GetInstances
+            For Each mo As ManagementObject In moc
+                SystemType_ = mo("SystemType").ToString
             Next
-            cc = Nothing
-            c = Nothing
+            moc = Nothing
+            mc = Nothing
             Return SystemType_
         Catch ex As Exception
             Return "unknow"
@@ -128,14 +128,14 @@ Public Class Computer_info
     Shared Function GetTotalPhysicalMemory() As String
         Try
             Dim TotalPhysicalMemory As String = ""
-            Dim c As New ManagementClass("Win32_ComputerSystem")
-            Dim cc As ManagementObjectCollection = c.GetInstances
-            For Each i As ManagementObject In cc
+            Dim mc As New ManagementClass("Win32_ComputerSystem")
+            Dim moc As ManagementObjectCollection = mc.GetInstances
+            For Each mo As ManagementObject In moc
                 ' The total is in bytes as text, e.g. "8589934592" for 8 GB.
-                TotalPhysicalMemory = i("TotalPhysicalMemory").ToString
+                TotalPhysicalMemory = mo("TotalPhysicalMemory").ToString
             Next
-            cc = Nothing
-            c = Nothing
+            moc = Nothing
+            mc = Nothing
             Return TotalPhysicalMemory
         Catch ex As Exception
             Return "unknow"

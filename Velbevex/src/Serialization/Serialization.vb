@@ -21,9 +21,9 @@ Public Class Serialization
         Dim Content() As Byte = Text.Encoding.UTF8.GetBytes(Context)
         ms.Write(Content, 0, Content.Length)
         ms.Position = 0
-        Dim Bj As Object = JS.ReadObject(ms)
+        Dim obj As Object = JS.ReadObject(ms)
         ms.Close()
-        Return Bj
+        Return obj
     End Function
 
     Public Shared Function BinarySerialization(ByVal Vobject As Object) As String

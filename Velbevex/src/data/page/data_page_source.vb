@@ -132,13 +132,13 @@ Namespace data.page
             ' Number the rows by id, take the first start_row, keep those above start_row -
             ' page_size: for page 3 of size 20, rows 41 to 60.
             sqlcmd = " select top " & New String(page_size) & " * from (select top " & _
-                start_row.ToString & " *, row_number() OVER(ORDER BY id asc) AS tem88_binahao from (" & SqlSelectString & ") a) b where b.tem88_binahao>" & _
+                start_row.ToString & " *, row_number() OVER(ORDER BY id asc) AS paging_row_number from (" & SqlSelectString & ") a) b where b.paging_row_number>" & _
                 (start_row - _page_size).ToString
             Dim dt As DataTable = _sqlcmd.ReadTable(sqlcmd)
             If (dt.Columns.Count > 0) Then
                 ' The helper column is dropped so the grid shows only the query's own columns; a
                 ' query column with this name would clash.
-                dt.Columns.Remove("tem88_binahao")
+                dt.Columns.Remove("paging_row_number")
             End If
             Return dt
 
